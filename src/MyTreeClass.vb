@@ -1,0 +1,102 @@
+Imports Microsoft.VisualBasic
+Imports System.Data
+Imports System.Security.Cryptography
+Imports MySql.Data.MySqlClient
+Imports System.Web.UI
+Imports System.Web.UI.WebControls
+Imports System.Linq
+Imports System.Web
+Imports System.Web.UI.HtmlControls
+
+Public Class MyTreeClass
+
+    Private objDataClass As New myDataClass
+    Private SqlInf As String
+    Private MySqlCmd As MySqlCommand
+    Private my_DA As MySqlDataAdapter
+    Private my_DS As DataSet
+    Private my_DT As DataTable
+    Private my_DA1 As MySqlDataAdapter
+    Private my_DS1 As DataSet
+    Private my_DT1 As DataTable
+    Private SqlStr As String
+
+    Private Sub treeNode_Population(ByVal str1 As String, ByVal tmpTreenode As TreeNode)
+
+        Dim node As TreeNode
+
+        ' Children of a node are the rows whose SCode equals that node's Code.
+        Dim query = From formname In my_DT
+            Where formname.Field(Of String)("SCode") = str1
+            Select Code = formname.Field(Of String)("Code"), MenuName = formname.Field(Of String)("MenuName"), MenuURL = formname.Field(Of String)("MenuURL")
+
+        For Each sales In query
+            node = New TreeNode(sales.MenuName)
+            node.Value = sales.Code
+            node.NavigateUrl = sales.MenuURL
+            tmpTreenode.ChildNodes.Add(node)
+            ' Recursion has no depth limit, so rows that refer back to an ancestor recurse until
+            ' the stack overflows.
+            treeNode_Population(sales.Code, node)
+        Next
+
+    End Sub
+
+    ''' <summary>
+    ''' Fills vTree with the members whose BatchID is MemID, each followed by its own members below
+    ''' it. Existing nodes are cleared first.
+    ''' </summary>
+    Public Sub Tree_Populate_Agent(ByVal vTree As TreeView, ByVal MemID As String, ByVal UserType As String)
+
+        ' User type "051" loads every member. Any other type loads only the members linked in
+        ' memdetl to this BatchID.
+        If UserType = "051" Then
+            my_DA1 = New MySqlDataAdapter("Select MemCode,MemName,BatchID from memmast", objDataClass.db)
+        Else
+            Dim selectCmd As New MySqlCommand("Select c.MemCode,a.MemName,a.BatchID from memmast a,memdetl c where a.MemCode=c.MemCode and c.BatchID=@BatchID", objDataClass.db)
+            ' A Nothing MemID is sent as an empty string.
+            selectCmd.Parameters.AddWithValue("@BatchID", If(MemID, ""))
+            my_DA1 = New MySqlDataAdapter(selectCmd)
+        End If
+
+        my_DS1 = New DataSet
+        my_DA1.Fill(my_DS1, "Mem_Mast")
+        my_DT1 = New DataTable
+        my_DT1 = my_DS1.Tables("Mem_Mast")
+
+        vTree.Nodes.Clear()
+        Dim Cnt As Integer = 1
+
+        Dim query = From memmast In my_DT1
+            Where memmast.Field(Of String)("BatchID") = MemID And Not memmast.Field(Of String)("memCode") = MemID
+            Select MemCode = memmast.Field(Of String)("memCode"), MemName = memmast.Field(Of String)("memName")
+
+        For Each sales In query
+            ' The node text is "Name  ( Code )" and the value is the member code.
+            Dim node As TreeNode = New TreeNode(sales.MemName + "  ( " + sales.MemCode + " )")
+            node.Value = sales.MemCode
+            vTree.Nodes.Add(node)
+            treeNode_Population_Agent(sales.MemCode, node, Cnt)
+        Next
+        my_DS1.Dispose()
+        my_DA1.Dispose()
+    End Sub
+
+    Private Sub treeNode_Population_Agent(ByVal str1 As String, ByVal tmpTreenode As TreeNode, ByVal lbl As Integer)
+        Dim node As TreeNode
+        lbl = lbl + 1
+        ' Searches the same loaded table at every level, so only members fetched by the first
+        ' query can appear.
+        Dim query = From memmast In my_DT1
+            Where memmast.Field(Of String)("BatchID") = str1
+            Select MemCode = memmast.Field(Of String)("memCode"), MemName = memmast.Field(Of String)("memName")
+
+        For Each sales In query
+            node = New TreeNode(sales.MemName + "  ( " + sales.MemCode + " )")
+            node.Value = sales.MemCode
+            tmpTreenode.ChildNodes.Add(node)
+            treeNode_Population_Agent(sales.MemCode, node, lbl)
+        Next
+    End Sub
+
+End Class
