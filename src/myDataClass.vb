@@ -234,7 +234,6 @@ Public Class myDataClass
             MyStringMenu += "<li><a href='Logout.aspx'>Logout</a></li>"
         End If
         DynamicMenuList = MyStringMenu
-        Return ""
     End Function
 
 End Class
