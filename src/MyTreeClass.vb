@@ -43,6 +43,34 @@ Public Class MyTreeClass
     End Sub
 
     ''' <summary>
+    ''' Fills vTree with the menumast rows whose SCode is SCode, each followed by the rows below it.
+    ''' Existing nodes are cleared first. Top-level rows hold an empty SCode.
+    ''' </summary>
+    Public Sub Tree_Populate(ByVal vTree As TreeView, ByVal SCode As String)
+
+        my_DA = New MySqlDataAdapter("Select Code,SCode,MenuName,MenuURL from menumast", objDataClass.db)
+        my_DS = New DataSet
+        my_DA.Fill(my_DS, "Menu_Mast")
+        my_DT = my_DS.Tables("Menu_Mast")
+
+        vTree.Nodes.Clear()
+
+        Dim query = From formname In my_DT
+            Where formname.Field(Of String)("SCode") = SCode
+            Select Code = formname.Field(Of String)("Code"), MenuName = formname.Field(Of String)("MenuName"), MenuURL = formname.Field(Of String)("MenuURL")
+
+        For Each sales In query
+            Dim node As TreeNode = New TreeNode(sales.MenuName)
+            node.Value = sales.Code
+            node.NavigateUrl = sales.MenuURL
+            vTree.Nodes.Add(node)
+            treeNode_Population(sales.Code, node)
+        Next
+        my_DS.Dispose()
+        my_DA.Dispose()
+    End Sub
+
+    ''' <summary>
     ''' Fills vTree with the members whose BatchID is MemID, each followed by its own members below
     ''' it. Existing nodes are cleared first.
     ''' </summary>
