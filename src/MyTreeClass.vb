@@ -21,23 +21,23 @@ Public Class MyTreeClass
     Private my_DT1 As DataTable
     Private SqlStr As String
 
-    Private Sub treeNode_Population(ByVal str1 As String, ByVal tmpTreenode As TreeNode)
+    Private Sub treeNode_Population(ByVal parentCode As String, ByVal parentNode As TreeNode)
 
         Dim node As TreeNode
 
         ' Children of a node are the rows whose SCode equals that node's Code.
-        Dim query = From formname In my_DT
-            Where formname.Field(Of String)("SCode") = str1
-            Select Code = formname.Field(Of String)("Code"), MenuName = formname.Field(Of String)("MenuName"), MenuURL = formname.Field(Of String)("MenuURL")
+        Dim query = From menumast In my_DT
+            Where menumast.Field(Of String)("SCode") = parentCode
+            Select Code = menumast.Field(Of String)("Code"), MenuName = menumast.Field(Of String)("MenuName"), MenuURL = menumast.Field(Of String)("MenuURL")
 
-        For Each sales In query
-            node = New TreeNode(sales.MenuName)
-            node.Value = sales.Code
-            node.NavigateUrl = sales.MenuURL
-            tmpTreenode.ChildNodes.Add(node)
+        For Each menuRow In query
+            node = New TreeNode(menuRow.MenuName)
+            node.Value = menuRow.Code
+            node.NavigateUrl = menuRow.MenuURL
+            parentNode.ChildNodes.Add(node)
             ' Recursion has no depth limit, so rows that refer back to an ancestor recurse until
             ' the stack overflows.
-            treeNode_Population(sales.Code, node)
+            treeNode_Population(menuRow.Code, node)
         Next
 
     End Sub
@@ -55,16 +55,16 @@ Public Class MyTreeClass
 
         vTree.Nodes.Clear()
 
-        Dim query = From formname In my_DT
-            Where formname.Field(Of String)("SCode") = SCode
-            Select Code = formname.Field(Of String)("Code"), MenuName = formname.Field(Of String)("MenuName"), MenuURL = formname.Field(Of String)("MenuURL")
+        Dim query = From menumast In my_DT
+            Where menumast.Field(Of String)("SCode") = SCode
+            Select Code = menumast.Field(Of String)("Code"), MenuName = menumast.Field(Of String)("MenuName"), MenuURL = menumast.Field(Of String)("MenuURL")
 
-        For Each sales In query
-            Dim node As TreeNode = New TreeNode(sales.MenuName)
-            node.Value = sales.Code
-            node.NavigateUrl = sales.MenuURL
+        For Each menuRow In query
+            Dim node As TreeNode = New TreeNode(menuRow.MenuName)
+            node.Value = menuRow.Code
+            node.NavigateUrl = menuRow.MenuURL
             vTree.Nodes.Add(node)
-            treeNode_Population(sales.Code, node)
+            treeNode_Population(menuRow.Code, node)
         Next
         my_DS.Dispose()
         my_DA.Dispose()
