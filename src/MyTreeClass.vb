@@ -93,37 +93,37 @@ Public Class MyTreeClass
         my_DT1 = my_DS1.Tables("Mem_Mast")
 
         vTree.Nodes.Clear()
-        Dim Cnt As Integer = 1
+        Dim level As Integer = 1
 
         Dim query = From memmast In my_DT1
             Where memmast.Field(Of String)("BatchID") = MemID And Not memmast.Field(Of String)("memCode") = MemID
             Select MemCode = memmast.Field(Of String)("memCode"), MemName = memmast.Field(Of String)("memName")
 
-        For Each sales In query
+        For Each member In query
             ' The node text is "Name  ( Code )" and the value is the member code.
-            Dim node As TreeNode = New TreeNode(sales.MemName + "  ( " + sales.MemCode + " )")
-            node.Value = sales.MemCode
+            Dim node As TreeNode = New TreeNode(member.MemName + "  ( " + member.MemCode + " )")
+            node.Value = member.MemCode
             vTree.Nodes.Add(node)
-            treeNode_Population_Agent(sales.MemCode, node, Cnt)
+            treeNode_Population_Agent(member.MemCode, node, level)
         Next
         my_DS1.Dispose()
         my_DA1.Dispose()
     End Sub
 
-    Private Sub treeNode_Population_Agent(ByVal str1 As String, ByVal tmpTreenode As TreeNode, ByVal lbl As Integer)
+    Private Sub treeNode_Population_Agent(ByVal parentCode As String, ByVal parentNode As TreeNode, ByVal level As Integer)
         Dim node As TreeNode
-        lbl = lbl + 1
+        level = level + 1
         ' Searches the same loaded table at every level, so only members fetched by the first
         ' query can appear.
         Dim query = From memmast In my_DT1
-            Where memmast.Field(Of String)("BatchID") = str1
+            Where memmast.Field(Of String)("BatchID") = parentCode
             Select MemCode = memmast.Field(Of String)("memCode"), MemName = memmast.Field(Of String)("memName")
 
-        For Each sales In query
-            node = New TreeNode(sales.MemName + "  ( " + sales.MemCode + " )")
-            node.Value = sales.MemCode
-            tmpTreenode.ChildNodes.Add(node)
-            treeNode_Population_Agent(sales.MemCode, node, lbl)
+        For Each member In query
+            node = New TreeNode(member.MemName + "  ( " + member.MemCode + " )")
+            node.Value = member.MemCode
+            parentNode.ChildNodes.Add(node)
+            treeNode_Population_Agent(member.MemCode, node, level)
         Next
     End Sub
 
