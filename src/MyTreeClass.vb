@@ -89,7 +89,6 @@ Public Class MyTreeClass
 
         my_DS1 = New DataSet
         my_DA1.Fill(my_DS1, "Mem_Mast")
-        my_DT1 = New DataTable
         my_DT1 = my_DS1.Tables("Mem_Mast")
 
         vTree.Nodes.Clear()
