@@ -116,10 +116,10 @@ Public Class myDataClass
         Try
             ' The count runs first because the max query has no value on an empty table.
             mycountSql = "select count(*) from " + mTable
-            Dim cmdstr As New MySqlCommand(mycountSql, db)
+            Dim countCmd As New MySqlCommand(mycountSql, db)
             Dim mycount As Integer
             db.Open()
-            mycount = cmdstr.ExecuteScalar
+            mycount = countCmd.ExecuteScalar
             If mycount = 0 Then
                 Max_Code_Gen = Format(1, CodeFormat)
             Else
