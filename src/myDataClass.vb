@@ -160,7 +160,7 @@ Public Class myDataClass
         ' Strips the dots by joining the dot-separated parts with nothing between them.
         While Len(stIPAddress) <> 0
 
-            If Not InStr(1, stIPAddress, ".") <> 0 Then
+            If InStr(1, stIPAddress, ".") = 0 Then
                 strLocalIP = strLocalIP + stIPAddress
                 stIPAddress = ""
             Else
